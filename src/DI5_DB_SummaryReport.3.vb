@@ -1,0 +1,110 @@
+Imports System.Xml
+
+
+Partial Public Class DI5_DB_SummaryReport
+
+#Region "Public Methods"
+
+    Public Function MakeValidFileName(ByVal sFileName As String) As String
+        sFileName = Replace(sFileName, "[", "")
+        sFileName = Replace(sFileName, "]", "")
+        ' Dots are stripped too, so add any extension after cleaning.
+        sFileName = Replace(sFileName, ".", "")
+        sFileName = Replace(sFileName, "\", "")
+        sFileName = Replace(sFileName, "/", "")
+        sFileName = Replace(sFileName, "*", "")
+        sFileName = Replace(sFileName, Microsoft.VisualBasic.Chr(34), "")
+        sFileName = Replace(sFileName, "?", "")
+        sFileName = Replace(sFileName, "|", "")
+        sFileName = Replace(sFileName, "<", "")
+        sFileName = Replace(sFileName, ">", "")
+        sFileName = Replace(sFileName, ":", "")
+        sFileName = Replace(sFileName, "#", "")
+        Return sFileName
+    End Function
+
+#End Region
+
+#Region "Get Codes"
+
+    Private Function Get_IC_Info_Type(ByVal eICType As ICType) As String
+        ' Table name is prefix + "Indicator_Classifications" + language code; e.g. prefix "UT_"
+        ' and code "_en" give UT_Indicator_Classifications_en.
+        Dim sSQL As String = "SELECT IC_NID, IC_Parent_NId, IC_GId, IC_Name, IC_Global, IC_Info, IC_Type " & _
+                             " FROM " & msDBPrefix & "Indicator_Classifications" & msDBLngCode & _
+                             "  WHERE IC_Type='"
+
+        ' Each ICType maps to the two-letter code stored in IC_Type; a value with no Case leaves
+        ' IC_Type='' in the query.
+        Select Case eICType
+            Case ICType.Sector
+                sSQL = sSQL & "SC"
+            Case ICType.CF
+                sSQL = sSQL & "CF"
+            Case ICType.Convention
+                sSQL = sSQL & "CN"
+            Case ICType.Goal
+                sSQL = sSQL & "GL"
+            Case ICType.Institution
+                sSQL = sSQL & "IT"
+            Case ICType.Source
+                sSQL = sSQL & "SR"
+            Case ICType.Theme
+                sSQL = sSQL & "TH"
+        End Select
+        ' Sorting by parent first keeps children of the same parent together, alphabetical within
+        ' each group.
+        sSQL = sSQL & "' ORDER BY IC_Parent_NId, IC_Name"
+
+        Get_IC_Info_Type = sSQL
+    End Function
+
+    Friend Function GetLanguageFile() As System.Xml.XmlDocument
+        Dim lngFile As New Xml.XmlDocument
+        lngFile.Load(msLngFile)
+        GetLanguageFile = lngFile
+        lngFile = Nothing
+    End Function
+    Friend Function GetLngStringValue(ByVal p_FileName As XmlDocument, ByVal p_Key As String) As String
+        ' GetElementById finds only attributes declared as ID in the file's DTD, and keys are
+        ' upper-cased first; a missing key returns Nothing and the attribute read throws.
+        GetLngStringValue = p_FileName.GetElementById(p_Key.ToUpper).Attributes("value").Value
+    End Function
+#End Region
+
+#Region "Excel Methods"
+
+    Private Sub Terminate_Excel(ByRef mxlHandel As Integer)
+        Const PROCESS_ALL_ACCESS As Int32 = &H1F0FFF
+        Dim RTA As Integer, WPid As Integer, ExHandel As Integer, ExRez As Integer
+        ' Maps the Excel window handle to its owning process id.
+        RTA = GetWindowThreadProcessId(mxlHandel, WPid)
+        ExHandel = OpenProcess(PROCESS_ALL_ACCESS, False, WPid)
+        ' OpenProcess returns 0 on failure, so nothing is terminated or closed then.
+        If ExHandel Then
+            ExRez = TerminateProcess(ExHandel, 0&)
+            Call CloseHandle(ExHandel)
+        End If
+    End Sub
+
+#End Region
+
+#Region "Private Classes"
+    Enum DBType
+        ACCESS = 1
+        SQL_SERVER = 2
+        ORACLE = 3
+    End Enum
+    Private Enum ICType
+        Sector = 0
+        Goal = 1
+        CF = 2
+        Theme = 3
+        Source = 4
+        Institution = 5
+        Convention = 6
+    End Enum
+
+    Public Delegate Sub DI_ProcessCompleted(ByVal iProcessAt As Integer)
+#End Region
+End Class
