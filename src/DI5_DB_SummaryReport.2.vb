@@ -26,7 +26,7 @@ Partial Public Class DI5_DB_SummaryReport
         Dim lArraySize As Integer
         Dim rRow As System.Data.DataRow
         Dim rDataRows() As System.Data.DataRow
-        Dim rdICLevel As OleDbDataReader
+        Dim rdICLevel As IDataReader
         Dim i As Integer
         Dim x As Integer
         Dim lLevel As Integer
