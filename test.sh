@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Installs what is missing (mono-devel, mariadb-server), starts MariaDB, loads the schema and the
-# tests' data into the test database, builds the library and its stubs, and runs the tests.
+# tests' data into the test database, builds the library, its stubs and the example, and runs the tests.
 set -euo pipefail
 cd "$(dirname "$0")"
 export DI5_DB_SERVER=${DI5_DB_SERVER:-localhost} DI5_DB_NAME=${DI5_DB_NAME:-di5_test}
@@ -17,4 +17,5 @@ CREATE USER IF NOT EXISTS '$DI5_DB_USER'@'localhost' IDENTIFIED BY '$DI5_DB_PASS
 GRANT ALL ON \`$DI5_DB_NAME\`.* TO '$DI5_DB_USER'@'localhost';
 SQL
 cat src/schema.sql tests/data.sql | mariadb "$DI5_DB_NAME"
+dotnet build example/Example.vbproj
 dotnet test tests/DI5DBSummaryReport.Tests.vbproj

@@ -23,6 +23,35 @@ Partial Public Class DI5_DB_SummaryReport
         Return sFileName
     End Function
 
+    '=================================================================
+    'makes the summary report: one sheet a classification type, saved to diprop_FileDestination
+    '=================================================================
+    Public Sub MakeSummaryReport()
+        Dim oExcel As Object
+        Dim oExlWB As Object
+        Dim eICType As ICType
+        Dim lxlHandle As Integer
+
+        oExcel = CreateObject("Excel.Application")
+        oExlWB = oExcel.Workbooks.Add()
+        For eICType = ICType.Sector To ICType.Convention
+            FillIC(eICType, oExlWB.Worksheets.Add())
+            RaiseEvent DI_ProcessAt(CInt((eICType + 1) * 100 / 7))
+        Next
+        oExlWB.SaveAs(msFileDestination)
+        oExlWB.Close()
+
+        ' Excel is ended through its window. The Windows calls may fail where there are none, and
+        ' the saved report does not depend on them.
+        Try
+            oExcel.Caption = "DI5_DB_SummaryReport " & Guid.NewGuid().ToString()
+            lxlHandle = FindWindow("XLMAIN", oExcel.Caption)
+            oExcel.Quit()
+            Terminate_Excel(lxlHandle)
+        Catch ex As Exception
+        End Try
+    End Sub
+
 #End Region
 
 #Region "Get Codes"
