@@ -14,8 +14,8 @@ Partial Public Class DI5_DB_SummaryReport
         'setting the column infomarion for these ie each indetifer
         dcPk(0) = dt.Columns.Add("ID", GetType(Integer))
         dcPk(0).Unique = True
-        ' A duplicate IC_Nid makes Rows.Add fail, and the outer handler then ends the method
-        ' with the sheet unfilled.
+        ' A duplicate IC_Nid makes Rows.Add fail, and the outer handler then passes the error
+        ' on with the sheet unfilled.
         dt.PrimaryKey = dcPk
         dt.Columns.Add("Parent_ID", GetType(Integer))
         dt.Columns.Add("LABEL", GetType(String))
@@ -136,6 +136,7 @@ Partial Public Class DI5_DB_SummaryReport
                         " AND IUS.Indicator_NId=I.Indicator_NId AND IUS.Unit_NId=U.Unit_NId AND IUS.Subgroup_Val_NId=SG.Subgroup_Val_NId")
                     Catch exp As Exception
                         MsgBox(exp.Message)
+                        Throw
                     End Try
 
                     If rdArray.Count > 0 Then
@@ -346,6 +347,7 @@ Partial Public Class DI5_DB_SummaryReport
 
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' This closes the reader when an error stops the method before the reader is
             ' closed above.

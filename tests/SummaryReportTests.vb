@@ -6,8 +6,8 @@ Public Class SummaryReportTests
     Private Shared ReadOnly miProcessAt As New List(Of Integer)
     Private Shared ReadOnly moSheets As Dictionary(Of String, List(Of String)) = MakeReport()
 
-    Private Shared Function MakeReport() As Dictionary(Of String, List(Of String))
-        Dim oReport As New DI5_DB_SummaryReport With {
+    Private Shared Function NewReport() As DI5_DB_SummaryReport
+        Return New DI5_DB_SummaryReport With {
             .diprop_DatabaseSource = If(Environment.GetEnvironmentVariable("DI5_DB_SERVER"), "localhost"),
             .diprop_Database_Name = If(Environment.GetEnvironmentVariable("DI5_DB_NAME"), "di5_test"),
             .diprop_Database_User = If(Environment.GetEnvironmentVariable("DI5_DB_USER"), "di5"),
@@ -16,6 +16,10 @@ Public Class SummaryReportTests
             .diprop_LanguageFile = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "English.xml"),
             .diprop_FontName = "Arial", .diprop_FontSize = 10,
             .diprop_FileDestination = IO.Path.GetTempFileName()}
+    End Function
+
+    Private Shared Function MakeReport() As Dictionary(Of String, List(Of String))
+        Dim oReport = NewReport()
         AddHandler oReport.DI_ProcessAt, Sub(iProcessAt) miProcessAt.Add(iProcessAt)
         oReport.MakeSummaryReport()
 
@@ -63,5 +67,15 @@ Public Class SummaryReportTests
         ' Each sheet holds only its own type.
         Assert.Equal({"1" & vbTab & "End Poverty" & vbTab & "Poverty rate" & vbTab & "Percent" & vbTab & "Total"}, moSheets("Goal").Skip(4))
         Assert.Equal(4, moSheets("Conceptual Framework").Count)
+    End Sub
+
+    <Fact>
+    Public Sub MakeSummaryReport_PassesOnWhatStopsASheet()
+        ' Without its language file no sheet can be filled, and no report is saved.
+        Dim oReport = NewReport()
+        oReport.diprop_LanguageFile = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Missing.xml")
+        oReport.diprop_FileDestination = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString())
+        Assert.Throws(Of IO.FileNotFoundException)(Sub() oReport.MakeSummaryReport())
+        Assert.False(IO.File.Exists(oReport.diprop_FileDestination))
     End Sub
 End Class
