@@ -1,5 +1,4 @@
 Imports DI5_DB
-Imports System.Data.OleDb
 
 Partial Public Class DI5_DB_SummaryReport
 
@@ -23,7 +22,6 @@ Partial Public Class DI5_DB_SummaryReport
 
         Dim dbCommand As DI5_DB.DataBase
         Dim sArrayString() As String
-        Dim lArraySize As Integer
         Dim rRow As System.Data.DataRow
         Dim rDataRows() As System.Data.DataRow
         Dim rdICLevel As IDataReader
@@ -36,8 +34,6 @@ Partial Public Class DI5_DB_SummaryReport
         Dim oRecArray As Object
         Dim oRecTemp As Object
         Dim lvExcelRow    As Integer
-        Dim lvExcelCols   As Integer
-        Dim lvRange       As Integer
         Dim lvCol         As Integer
         Dim lvSrNo        As Integer
         Dim lvArrayLength As Integer
