@@ -94,25 +94,25 @@ Partial Public Class DI5_DB_SummaryReport
         GetLanguageFile = lngFile
         lngFile = Nothing
     End Function
-    Friend Function GetLngStringValue(ByVal p_FileName As XmlDocument, ByVal p_Key As String) As String
+    Friend Function GetLngStringValue(ByVal p_LngDoc As XmlDocument, ByVal p_Key As String) As String
         ' GetElementById finds only attributes declared as ID in the file's DTD, and keys are
         ' upper-cased first; a missing key returns Nothing and the attribute read throws.
-        GetLngStringValue = p_FileName.GetElementById(p_Key.ToUpper).Attributes("value").Value
+        GetLngStringValue = p_LngDoc.GetElementById(p_Key.ToUpper).Attributes("value").Value
     End Function
 #End Region
 
 #Region "Excel Methods"
 
-    Private Sub Terminate_Excel(ByRef mxlHandel As Integer)
+    Private Sub Terminate_Excel(ByRef lxlHandle As Integer)
         Const PROCESS_ALL_ACCESS As Int32 = &H1F0FFF
-        Dim RTA As Integer, WPid As Integer, ExHandel As Integer, ExRez As Integer
+        Dim WPid As Integer, ExHandle As Integer
         ' Maps the Excel window handle to its owning process id.
-        RTA = GetWindowThreadProcessId(mxlHandel, WPid)
-        ExHandel = OpenProcess(PROCESS_ALL_ACCESS, False, WPid)
+        Call GetWindowThreadProcessId(lxlHandle, WPid)
+        ExHandle = OpenProcess(PROCESS_ALL_ACCESS, False, WPid)
         ' OpenProcess returns 0 on failure, so nothing is terminated or closed then.
-        If ExHandel Then
-            ExRez = TerminateProcess(ExHandel, 0&)
-            Call CloseHandle(ExHandel)
+        If ExHandle Then
+            Call TerminateProcess(ExHandle, 0)
+            Call CloseHandle(ExHandle)
         End If
     End Sub
 
