@@ -28,8 +28,8 @@ Partial Public Class DI5_DB_SummaryReport
         Dim i As Integer
         Dim x As Integer
         Dim lLevel As Integer
-        Dim oICArray() As Object
-        Dim rdArray As DataView
+        Dim oSortKeys() As Object
+        Dim dvRecords As DataView
         Dim oTemp As Object
         Dim oRecArray As Object
         Dim oRecTemp As Object
@@ -115,7 +115,7 @@ Partial Public Class DI5_DB_SummaryReport
                 If dt.Rows(i).Item("Parent_ID").ToString() <> "-99" Then
                     'extract the information
                     Try
-                        rdArray = dbCommand.ExtractDataView("SELECT IUS.IUSNId, I.Indicator_Name, U.Unit_Name, SG.Subgroup_val FROM " & msDBPrefix & _
+                        dvRecords = dbCommand.ExtractDataView("SELECT IUS.IUSNId, I.Indicator_Name, U.Unit_Name, SG.Subgroup_val FROM " & msDBPrefix & _
                         "Indicator_Unit_Subgroup IUS, " & msDBPrefix & _
                         "Indicator_Classifications_IUS CIUS, " & msDBPrefix & _
                         "Indicator" & _
@@ -135,8 +135,8 @@ Partial Public Class DI5_DB_SummaryReport
                         Throw
                     End Try
 
-                    If rdArray.Count > 0 Then
-                        For Each rRow1 In rdArray
+                    If dvRecords.Count > 0 Then
+                        For Each rRow1 In dvRecords
                             oTemp = New Object(lvArrayLength - 1) {}
                             ' Levels fill from index 0, so a leaf shallower than the deepest
                             ' one leaves its later level cells empty.
@@ -209,19 +209,19 @@ Partial Public Class DI5_DB_SummaryReport
                 ' record. That blank row sorts to the end.
                 oRecTemp = oExlWS.Range(oExlWS.Cells(5, 1), oExlWS.Cells(5 + i - 1, lvArrayLength + 1))
 
-                oICArray = New Object(2) {}
+                oSortKeys = New Object(2) {}
 
 
                 ' The keys are the first three level columns, because column 1 holds the
                 ' serial number.
-                oICArray(0) = oExlWS.Range(oExlWS.Cells(5, 2), oExlWS.Cells(5 + i - 1, 2))
-                oICArray(1) = oExlWS.Range(oExlWS.Cells(5, 3), oExlWS.Cells(5 + i - 1, 3))
-                oICArray(2) = oExlWS.Range(oExlWS.Cells(5, 4), oExlWS.Cells(5 + i - 1, 4))
+                oSortKeys(0) = oExlWS.Range(oExlWS.Cells(5, 2), oExlWS.Cells(5 + i - 1, 2))
+                oSortKeys(1) = oExlWS.Range(oExlWS.Cells(5, 3), oExlWS.Cells(5 + i - 1, 3))
+                oSortKeys(2) = oExlWS.Range(oExlWS.Cells(5, 4), oExlWS.Cells(5 + i - 1, 4))
 
 
-                oRecTemp.Sort(Key1:=oICArray(0), Order1:=Excel.XlSortOrder.xlAscending, _
-                              Key2:=oICArray(1), Order2:=Excel.XlSortOrder.xlAscending, _
-                              Key3:=oICArray(2), Order3:=Excel.XlSortOrder.xlAscending, _
+                oRecTemp.Sort(Key1:=oSortKeys(0), Order1:=Excel.XlSortOrder.xlAscending, _
+                              Key2:=oSortKeys(1), Order2:=Excel.XlSortOrder.xlAscending, _
+                              Key3:=oSortKeys(2), Order3:=Excel.XlSortOrder.xlAscending, _
                               Header:=Excel.XlYesNoGuess.xlGuess, OrderCustom:=1, MatchCase:=False, _
                               Orientation:=Excel.XlSortOrientation.xlSortColumns, _
                               DataOption1:=Excel.XlSortDataOption.xlSortTextAsNumbers)
@@ -293,7 +293,7 @@ Partial Public Class DI5_DB_SummaryReport
             'Filling destinct collection if its a source report
             If eICType = ICType.Source Then
                 'fill all the sources and determine which source has missing information
-                rdArray = dbCommand.ExtractDataView("SELECT IC_Name " & _
+                dvRecords = dbCommand.ExtractDataView("SELECT IC_Name " & _
                                     " FROM " & _
                                     msDBPrefix & _
                                     "Indicator_Classifications" & _
@@ -306,8 +306,8 @@ Partial Public Class DI5_DB_SummaryReport
 
                 ' Rows come only from non-root source entries whose IC_Info is null or blank.
                 ' If there are none, no missing list is written.
-                If rdArray.Count > 0 Then
-                    For Each rRow1 In rdArray
+                If dvRecords.Count > 0 Then
+                    For Each rRow1 In dvRecords
                         oTemp = New Object(0) {}
                         oTemp(0) = rRow1.Item("IC_Name").ToString()
                         colRecords.Add(oTemp)
@@ -357,9 +357,9 @@ Partial Public Class DI5_DB_SummaryReport
                 dbCommand = Nothing
             End If
 
-            If Not IsNothing(rdArray) Then
-                rdArray.Dispose()
-                rdArray = Nothing
+            If Not IsNothing(dvRecords) Then
+                dvRecords.Dispose()
+                dvRecords = Nothing
             End If
         End Try
     End Function
