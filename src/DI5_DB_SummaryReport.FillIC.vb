@@ -13,8 +13,8 @@ Partial Public Class DI5_DB_SummaryReport
         'setting the column infomarion for these ie each indetifer
         dcPk(0) = dt.Columns.Add("ID", GetType(Integer))
         dcPk(0).Unique = True
-        ' A duplicate IC_Nid makes Rows.Add fail, and the outer handler then passes the error
-        ' on with the sheet unfilled.
+        ' A duplicate IC_Nid makes Rows.Add fail, and the error is passed on with the sheet
+        ' unfilled.
         dt.PrimaryKey = dcPk
         dt.Columns.Add("Parent_ID", GetType(Integer))
         dt.Columns.Add("LABEL", GetType(String))
@@ -342,8 +342,6 @@ Partial Public Class DI5_DB_SummaryReport
                 End If
 
             End If
-        Catch ex As Exception
-            Throw
         Finally
             ' This closes the reader when an error stops the method before the reader is
             ' closed above.
